@@ -88,7 +88,7 @@ Public Class Routine
   Private Sub mLoadPermissions()
     Try
       If mIsAdministrator() Then Exit Sub
-      If mGetArguments.ContainsKey("runas") Then Exit Sub
+      If mGetCommandLineArgs.Contains("/runas") Then Exit Sub
 
       Dim lArguments As List(Of String) = mGetCommandLineArgs()
       lArguments.Add("/runas")
@@ -96,7 +96,7 @@ Public Class Routine
       Dim lProcessStartInfo As New ProcessStartInfo
       lProcessStartInfo.WorkingDirectory = Environment.CurrentDirectory
       lProcessStartInfo.FileName = _executableFile.FullName
-      lProcessStartInfo.Arguments = String.Join(" ", lArguments.ToArray())
+      lProcessStartInfo.Arguments = mJoinArguments(lArguments)
       lProcessStartInfo.UseShellExecute = True
       lProcessStartInfo.Verb = "runas"
       _permissionProcess = Process.Start(lProcessStartInfo)
@@ -382,6 +382,8 @@ Public Class Routine
       lProcess.StartInfo.FileName = _toolFileZip.FullName
       lProcess.StartInfo.Arguments = "x """ & _downloadFile.FullName & """ -o""" & _applicationDirectory.FullName & """ -aoa"
       lProcess.Start()
+      lProcess.BeginOutputReadLine()
+      lProcess.BeginErrorReadLine()
       lProcess.WaitForExit()
 
       Dim lFileVersion As String = Path.Combine(_applicationDirectory.FullName, "Version.md5")
@@ -398,7 +400,7 @@ Public Class Routine
     Dim lProcessStartInfo As New ProcessStartInfo
     lProcessStartInfo.WorkingDirectory = _applicationDirectory.FullName
     lProcessStartInfo.FileName = _applicationFile.FullName
-    lProcessStartInfo.Arguments = String.Join(" ", lArguments.ToArray())
+    lProcessStartInfo.Arguments = mJoinArguments(lArguments)
     lProcessStartInfo.UseShellExecute = True
 
     Try
@@ -495,6 +497,11 @@ Public Class Routine
       End If
     Next
     Return lList
+  End Function
+
+  ' Quotes each argument, doubling trailing backslashes so they don't escape the closing quote.
+  Private Function mJoinArguments(ByVal iArguments As IList(Of String)) As String
+    Return String.Join(" ", iArguments.Select(Function(iArgument) """" & Text.RegularExpressions.Regex.Replace(iArgument, "(\\+)$", "$1$1") & """").ToArray())
   End Function
 #End Region
 

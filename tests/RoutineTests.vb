@@ -34,7 +34,7 @@ Public Class RoutineTests
 
   <Fact>
   Public Sub mFirstUpdateInstallsAndStartsApplication()
-    Dim lRoot As String = mNewRoot()
+    Dim lRoot As String = Directory.CreateDirectory(Path.Combine(mNewRoot(), "BRIGHT Root")).FullName
     mWithService(_served, Sub() mRun("/root:" & lRoot, "/update"))
 
     Dim lZip As String = Path.Combine(lRoot, "BRIGHT-Install", "Download", "BRIGHT-Support-Desktop.zip")
@@ -48,6 +48,23 @@ Public Class RoutineTests
     Assert.True(New FileInfo(Path.Combine(lRoot, "BRIGHT-Tool", "7za.exe")).Length > 0)
     Assert.True(New FileInfo(Path.Combine(lRoot, "BRIGHT-Tool", "wget.exe")).Length > 0)
     Assert.Contains("/root:" & lRoot, mWaitForFile(Path.Combine(lApplication, "BRIGHT-Support-Desktop-Application.exe.commandline")))
+  End Sub
+
+  <Fact>
+  Public Sub mUpdateUnpacksArchiveWithManyFiles()
+    Dim lServed As String = mNewRoot()
+    Dim lZip As String = Path.Combine(lServed, "BRIGHT-Support", "Downloads", "BRIGHT-Support-Desktop.zip")
+    Directory.CreateDirectory(Path.GetDirectoryName(lZip))
+    File.Copy(_servedZip, lZip)
+    Using lArchive As New Compression.ZipArchive(File.Open(lZip, FileMode.Open), Compression.ZipArchiveMode.Update)
+      For lIndex As Integer = 1 To 1000
+        lArchive.CreateEntry("Data/" & lIndex.ToString.PadLeft(100, "0"c))
+      Next
+    End Using
+
+    Dim lRoot As String = mNewRoot()
+    mWithService(lServed, Sub() Assert.True(Task.Run(Sub() mRun("/root:" & lRoot, "/update")).Wait(60000)))
+    Assert.Equal(mMd5(lZip), File.ReadAllText(Path.Combine(lRoot, "BRIGHT-Support", "Application", "Version.md5")))
   End Sub
 
   <Fact>

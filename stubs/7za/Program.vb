@@ -1,6 +1,7 @@
 ' Stand-in for the 7-Zip command line, for what the launcher asks of it:
 ' x "<zip>" -o"<folder>" -aoa (extract all, overwrite all), with the framework's zip classes.
-' A bad archive ends with a message and exit code 2.
+' Like the tool, it prints a line for each file it extracts. A bad archive ends with a message
+' and exit code 2.
 Imports System.IO
 Imports System.IO.Compression
 
@@ -11,6 +12,7 @@ Module Program
       Using lArchive As ZipArchive = ZipFile.OpenRead(iArguments(1))
         For Each lEntry As ZipArchiveEntry In lArchive.Entries
           Dim lTarget As String = Path.Combine(lFolder, lEntry.FullName)
+          Console.WriteLine("Extracting  " & lEntry.FullName)
           Directory.CreateDirectory(Path.GetDirectoryName(lTarget))
           If lEntry.Name <> "" Then lEntry.ExtractToFile(lTarget, True)
         Next
