@@ -26,8 +26,8 @@ Public Class Main
         ' Started on Shown so the form is visible before updates arrive. A new Thread is a
         ' foreground thread by default, so the process stays alive until mExecute returns, even
         ' after this form closes.
-        Dim xThread As New Threading.Thread(AddressOf _routine.mExecute)
-        xThread.Start()
+        Dim lThread As New Threading.Thread(AddressOf _routine.mExecute)
+        lThread.Start()
     End Sub
 
     Private Sub hOnCloseClick(iSender As Object, iEventArgs As System.EventArgs) Handles wBtnClose.Click
@@ -47,7 +47,7 @@ Public Class Main
         wTxtState.Text += If(wTxtState.Text.Length > 0, vbCrLf, "")
         wTxtState.Text += iLabel
         wTxtState.Text += If(_routine.pResultException IsNot Nothing, vbCrLf & _routine.pResultException.ToString, "")
-        wTxtState.Visible = If(_routine.pResultException Is Nothing, False, True)
+        wTxtState.Visible = _routine.pResultException IsNot Nothing
         ' Every update made while pResultException is set adds another 200 pixels.
         If wTxtState.Visible Then Me.Height += 200
 
@@ -74,8 +74,8 @@ Public Class Main
 
 #Region "Initialize"
     Private Sub mInitVersion()
-        Dim xVersion As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
-        wLblVersion.Text = "v" + xVersion.FileVersion
+        Dim lVersion As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        wLblVersion.Text = "v" + lVersion.FileVersion
     End Sub
 
     Private Sub mInitRoutine()
