@@ -74,8 +74,7 @@ Public Class Routine
   End Sub
 
   Private Sub mLoadExecutable()
-    Dim lAssemblyInfo = (System.Reflection.Assembly.GetExecutingAssembly.CodeBase)
-    Dim lUri As New Uri(lAssemblyInfo)
+    Dim lUri As New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase)
     Dim lExecutableFile As String = lUri.LocalPath
 
     _executableFile = New FileInfo(lExecutableFile)
@@ -450,9 +449,9 @@ Public Class Routine
 
 #Region "Controls"
   Private Function mGetFolder(ByVal iDescription As String, ByVal iDefault As String) As String
-    Dim iResultText As String = Nothing
+    Dim lResultText As String = Nothing
     If _form.InvokeRequired Then
-      iResultText = _form.Invoke(
+      lResultText = _form.Invoke(
       New dGetFolder(AddressOf mGetFolder),
       iDescription, iDefault
       )
@@ -464,11 +463,11 @@ Public Class Routine
       lDialog.SelectedPath = iDefault
 
       If lDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-        iResultText = lDialog.SelectedPath
+        lResultText = lDialog.SelectedPath
       End If
     End If
 
-    Return iResultText
+    Return lResultText
   End Function
 #End Region
 
@@ -513,7 +512,6 @@ Public Class Routine
 
       Try
         If _executableArguments.Exists Then
-          Dim lArgumentsFile = File.ReadAllText(_executableArguments.FullName)
           Using lStreamReader As New StreamReader(_executableArguments.OpenRead)
             Do
               Dim lLine As String = lStreamReader.ReadLine
@@ -568,9 +566,7 @@ Public Class Routine
   Private Function mIsAdministrator() As Boolean
     Dim lIdentity As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent
     Dim lPrincipal As New System.Security.Principal.WindowsPrincipal(lIdentity)
-    Dim lResult As Boolean = lPrincipal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator)
-
-    Return lResult
+    Return lPrincipal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator)
   End Function
 #End Region
 
