@@ -2,7 +2,7 @@ Imports System.IO
 Imports WelviRa.NLibrary
 
 Public Class Routine
-#Region "Shared RoutineDeclare"
+#Region "Declares"
   Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
 
   Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Long
@@ -588,7 +588,7 @@ Public Class Routine
   Private _form As Form
 #End Region
 
-#Region "External Declare Shared"
+#Region "Fields"
   Dim _rootDirectory As DirectoryInfo
 
   Dim _executableDirectory As DirectoryInfo
